@@ -396,10 +396,7 @@ Public Class MainForm
             End With
             FileName.Text = f & "(" & PictureFrame.Image.Width & " x " & PictureFrame.Image.Height & ")"
 
-            Dim imageConv As New ImageConverter
-            Dim byteImage As Byte() = DirectCast _
-                        (imageConv.ConvertTo(PictureFrame.Image, GetType(Byte())), Byte())
-            DispExif(f, byteImage)
+            DispExif(f, IO.File.ReadAllBytes(f))
 
             ExifInfo.Visible = True
 
