@@ -257,7 +257,7 @@ Public Class MainForm
                 'ページをランダム選択
                 Dim pageNo As Integer = 1
                 Dim page As Integer
-                If _PDFPages > 1 Then pageNo = _cRandom.Next(_PDFPages)
+                If _PDFPages > 1 Then pageNo = _cRandom.Next(_PDFPages) + 1
 
                 CF.Wait(1000)
                 CF.LogWrite(New CF.LogParam(MsgType.ANY, _CurrentPdfFile & " page:" & pageNo & " loading"))
