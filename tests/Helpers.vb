@@ -21,6 +21,10 @@ Friend Module Helpers
         Settings("Path") = path
         Settings("AutoOffTime") = ""
         Settings("RefreshSecond") = 1
+        ' An earlier test's frame would go on showing its files.
+        For Each old As Form In Application.OpenForms.Cast(Of Form).ToList()
+            old.Dispose()
+        Next
         Dim f As New PhotoFrame.MainForm()
         f.Show()
         Pump(Function() Not f.BackgroundLoadFile.IsBusy, 10)
