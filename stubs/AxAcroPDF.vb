@@ -1,4 +1,4 @@
-' Stand-in for the Adobe PDF reader ActiveX control (there is no COM here). It renders no page:
+' Stand-in for the PDF reader ActiveX control (there is no COM here). It renders no page:
 ' it keeps the open file and the current page, and paints them as text.
 Namespace AxAcroPDFLib
 

@@ -45,10 +45,9 @@ Friend Module Helpers
     End Function
 
     Friend Function CallPrivate(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
-        Dim t As Type = If(TypeOf target Is Type, DirectCast(target, Type), target.GetType())
-        Dim m As MethodInfo = t.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static)
+        Dim m As MethodInfo = target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance)
         Try
-            Return m.Invoke(If(TypeOf target Is Type, Nothing, target), args)
+            Return m.Invoke(target, args)
         Catch ex As TargetInvocationException
             Throw ex.InnerException
         End Try
