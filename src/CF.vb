@@ -64,16 +64,20 @@ Public Class CF
                ' followed by a bare Lf.
                strLine = Replace(strLine, vbCrLf, "(\CrLf)")
                strLine = Replace(strLine, vbCr, "(\Cr)")
+               strLine = Replace(strLine, vbLf, "(\Lf)")
                newline &= strLine
 
                LogList.Add(newline)
 
                fileno = FreeFile()
                FileOpen(fileno, p & "LOG" & nowday & ".txt", OpenMode.Append)
-               For Each l In LogList
-                   PrintLine(fileno, l)
-               Next
-               FileClose(fileno)
+               Try
+                   For Each l In LogList
+                       PrintLine(fileno, l)
+                   Next
+               Finally
+                   FileClose(fileno)
+               End Try
                LogList.Clear()
            End SyncLock
        Catch

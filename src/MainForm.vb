@@ -81,6 +81,9 @@ Public Class MainForm
         Public dwFlags As Integer   'キーストロークフラグ   
         Public time As Integer   '関連するタイムスタンプ
         Public dwExtraInfo As IntPtr   '追加情報
+        ' INPUT's union is as large as MOUSEINPUT: 8 more bytes, so that INPUT is 28 bytes in a
+        ' 32-bit process and 40 in a 64-bit one.
+        Public pad1, pad2 As Integer
     End Structure
 
     <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> _
@@ -131,7 +134,7 @@ Public Class MainForm
     Private Sub ScreenSaverOff()
 
         Dim kEvents() As keyEvents
-        ReDim Preserve kEvents(2)
+        ReDim Preserve kEvents(1)
 
         kEvents(0).kCode = VK_SHIFT      'キーコード設定(Shift)
         kEvents(0).kFrg = 0              '押し下げ中にする
@@ -842,11 +845,13 @@ Public Class MainForm
         Dim txt As String = _ExifText
         ' Four black copies one pixel off around (5,10) with the orange text on top outline it on
         ' any photo.
-        e.Graphics.DrawString(txt, New Font("メイリオ", 9, FontStyle.Regular), New SolidBrush(Color.Black), 5, 11)
-        e.Graphics.DrawString(txt, New Font("メイリオ", 9, FontStyle.Regular), New SolidBrush(Color.Black), 5, 9)
-        e.Graphics.DrawString(txt, New Font("メイリオ", 9, FontStyle.Regular), New SolidBrush(Color.Black), 6, 10)
-        e.Graphics.DrawString(txt, New Font("メイリオ", 9, FontStyle.Regular), New SolidBrush(Color.Black), 4, 10)
-        e.Graphics.DrawString(txt, New Font("メイリオ", 9, FontStyle.Regular), New SolidBrush(Color.Orange), 5, 10)
+        Using fnt As New Font("メイリオ", 9, FontStyle.Regular)
+            e.Graphics.DrawString(txt, fnt, Brushes.Black, 5, 11)
+            e.Graphics.DrawString(txt, fnt, Brushes.Black, 5, 9)
+            e.Graphics.DrawString(txt, fnt, Brushes.Black, 6, 10)
+            e.Graphics.DrawString(txt, fnt, Brushes.Black, 4, 10)
+            e.Graphics.DrawString(txt, fnt, Brushes.Orange, 5, 10)
+        End Using
     End Sub
 
     Private Sub BackgroundPrepareMovie_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundPrepareMovie.DoWork
@@ -903,41 +908,44 @@ Public Class MainForm
         _IsMovieReady = False
         _CurrentVobFile = ""
         Try
-            Dim fs As New System.IO.FileStream(_CurrentMovieFile, IO.FileMode.Open, IO.FileAccess.Read)
-            Dim cd As New DiscUtils.Iso9660.CDReader(CType(fs, IO.Stream), True)
-            Dim vobFiles() As String = cd.GetFiles("", "*.vob*", IO.SearchOption.AllDirectories)
-            Console.WriteLine("vobFiles:" & vobFiles.Count)
-            If vobFiles.Length >= 1 Then
+            Using fs As New System.IO.FileStream(_CurrentMovieFile, IO.FileMode.Open, IO.FileAccess.Read)
+                Using cd As New DiscUtils.Iso9660.CDReader(CType(fs, IO.Stream), True)
+                    Dim vobFiles() As String = cd.GetFiles("", "*.vob*", IO.SearchOption.AllDirectories)
+                    Console.WriteLine("vobFiles:" & vobFiles.Count)
+                    If vobFiles.Length >= 1 Then
 
-                Dim alen As Integer
-                Dim n As Integer = _cRandom.Next(vobFiles.Length)
-                _CurrentVobFile = vobFiles(n)
-                Console.WriteLine("vobFilename:" & _CurrentVobFile)
-                CF.LogWrite(New CF.LogParam(MsgType.ANY, _CurrentMovieFile & " " & _CurrentVobFile & " Copy Start"))
+                        Dim alen As Integer
+                        ' This runs on a worker while the UI thread uses _cRandom, and Random is not
+                        ' thread-safe, so the worker takes its own.
+                        Dim n As Integer = New Random().Next(vobFiles.Length)
+                        _CurrentVobFile = vobFiles(n)
+                        Console.WriteLine("vobFilename:" & _CurrentVobFile)
+                        CF.LogWrite(New CF.LogParam(MsgType.ANY, _CurrentMovieFile & " " & _CurrentVobFile & " Copy Start"))
 
-                ' The old copy is deleted first because File.OpenWrite does not truncate. A
-                ' shorter VOB written over a longer one would otherwise keep the old tail.
-                CF.FileDelete(CF.GetAppPath & "temp.vob")
-                ' tempファイルの作成
-                Dim in_stream As IO.Stream = cd.OpenFile(_CurrentVobFile, IO.FileMode.Open, IO.FileAccess.Read)
-                Dim out_stream As IO.Stream = System.IO.File.OpenWrite(CF.GetAppPath & "temp.vob")
-                ' An upper bound of &H1FFFFFF gives a buffer of 33,554,432 bytes.
-                Dim bytes(&H1FFFFFF) As Byte
+                        ' The old copy is deleted first because File.OpenWrite does not truncate. A
+                        ' shorter VOB written over a longer one would otherwise keep the old tail.
+                        CF.FileDelete(CF.GetAppPath & "temp.vob")
+                        ' tempファイルの作成
+                        Using in_stream As IO.Stream = cd.OpenFile(_CurrentVobFile, IO.FileMode.Open, IO.FileAccess.Read)
+                            Using out_stream As IO.Stream = System.IO.File.OpenWrite(CF.GetAppPath & "temp.vob")
+                                ' An upper bound of &H1FFFFFF gives a buffer of 33,554,432 bytes.
+                                Dim bytes(&H1FFFFFF) As Byte
 
-                While True
-                    alen = in_stream.Read(bytes, 0, bytes.Length)
-                    If alen = 0 Then
-                        Exit While
+                                While True
+                                    alen = in_stream.Read(bytes, 0, bytes.Length)
+                                    If alen = 0 Then
+                                        Exit While
+                                    End If
+                                    out_stream.Write(bytes, 0, alen)
+                                End While
+                            End Using
+                        End Using
+                        Console.WriteLine("copy end")
+                        CF.LogWrite(New CF.LogParam(MsgType.ANY, _CurrentMovieFile & " " & _CurrentVobFile & " Copy End"))
+                        _IsMovieReady = True
                     End If
-                    out_stream.Write(bytes, 0, alen)
-                End While
-                ' Close
-                in_stream.Close()
-                out_stream.Close()
-                Console.WriteLine("copy end")
-                CF.LogWrite(New CF.LogParam(MsgType.ANY, _CurrentMovieFile & " " & _CurrentVobFile & " Copy End"))
-                _IsMovieReady = True
-            End If
+                End Using
+            End Using
         Catch ex As Exception
             CF.LogWrite(New CF.LogParam(MsgType.ANY, _CurrentMovieFile & " DVD ISO解析エラー:" & ex.Message))
         End Try

@@ -51,10 +51,10 @@ Public Module SendInput
     End Function
 
 
-    <StructLayout(LayoutKind.Explicit)> _
+    <StructLayout(LayoutKind.Sequential)> _
     Private Structure INPUT
-        <FieldOffset(0)> Public type As Integer
-        <FieldOffset(4)> Public mi As MOUSEINPUT
+        Public type As Integer
+        Public mi As MOUSEINPUT
     End Structure
 
     ''' <summary>
@@ -67,13 +67,13 @@ Public Module SendInput
         INPUT_HARDWARE
     End Enum
 
-    <StructLayout(LayoutKind.Explicit)> _
+    <StructLayout(LayoutKind.Sequential)> _
     Private Structure MOUSEINPUT
-        <FieldOffset(0)> Public dx As Integer
-        <FieldOffset(4)> Public dy As Integer
-        <FieldOffset(8)> Public mouseData As Integer
-        <FieldOffset(12)> Public dwFlags As Integer
-        <FieldOffset(16)> Public time As Integer
-        <FieldOffset(20)> Public dwExtraInfo As IntPtr
+        Public dx As Integer
+        Public dy As Integer
+        Public mouseData As Integer
+        Public dwFlags As Integer
+        Public time As Integer
+        Public dwExtraInfo As IntPtr
     End Structure
 End Module

@@ -118,6 +118,7 @@ Friend Class clsExifReader
 
         ' Parse the ExifTemp array for Exif tags
         ReDim aryIFDDir(-1)
+        Offset2ExifSubIFD = 0
         ' The offset is relative to the TIFF header. The usual value of 8 puts IFD0 right after
         ' the header.
         Call GetTags(Offset2TIFF + Me.Offset2IFD0)
@@ -130,7 +131,9 @@ Friend Class clsExifReader
         ' the byte array already contains all photo data
         Dim KK As Integer
 
-        If ExifTemp(0) <> &HFF And ExifTemp(1) <> &HD8 Then Return 0
+        If ExifTemp(0) <> &HFF Or ExifTemp(1) <> &HD8 Then Return 0
+        ' A marker found in an earlier image does not count.
+        Offset2APP1 = 0
         ' parse the ExifTemp array for the APP1 block
         For KK = 2 To UBound(ExifTemp) - 1
             ' The scan stops at the first APP1 marker. The bound UBound - 1 keeps KK + 1 inside

@@ -2,9 +2,9 @@ Public Class PictureTests
 
     ''' <summary>
     ''' A JPEG with an Exif block: make Canon, model EOS 5D, F 28/10, ISO 400, flash fired, in
-    ''' the byte order "II" or "MM".
+    ''' the byte order "II" or "MM". IFD0 points to the Exif IFD by the tag subIfdTag.
     ''' </summary>
-    Private Shared Function ExifJpeg(ByVal file As String, ByVal littleEndian As Boolean) As String
+    Private Shared Function ExifJpeg(ByVal file As String, ByVal littleEndian As Boolean, Optional ByVal subIfdTag As Integer = 34665) As String
         Dim tiff As New List(Of Byte)
         Dim put = Sub(value As Long, size As Integer)
                       Dim b(size - 1) As Byte
@@ -23,7 +23,7 @@ Public Class PictureTests
         put(3, 2)
         entry(271, 2, 6, 92, 4)
         entry(272, 2, 7, 98, 4)
-        entry(34665, 4, 1, 50, 4)
+        entry(subIfdTag, 4, 1, 50, 4)
         put(0, 4)
         put(3, 2)
         entry(33437, 5, 1, 106, 4)
@@ -78,6 +78,13 @@ Public Class PictureTests
         Assert.Equal("EOS 5D", exif(PhotoFrame.clsExifReader.ExifTagEnum.Model))
         Assert.Equal("28/10", exif(PhotoFrame.clsExifReader.ExifTagEnum.FNumber))
         Assert.Equal("400", exif(PhotoFrame.clsExifReader.ExifTagEnum.ISOSpeedRatings))
+
+        ' The same reader then takes images without an Exif IFD pointer, or without an APP1 block.
+        Dim noPointer As String = ExifJpeg(Path.Combine(dir, "nopointer.jpg"), True, 274)
+        Assert.True(exif.ExifLoad(noPointer, File.ReadAllBytes(noPointer)))
+        Assert.Equal("Canon", exif(PhotoFrame.clsExifReader.ExifTagEnum.Make))
+        Assert.Equal("", exif(PhotoFrame.clsExifReader.ExifTagEnum.ISOSpeedRatings))
+        Assert.False(exif.ExifLoad("cut.jpg", {&HFF, &HD8, &HFF, &HD9}))
 
         ' A JPEG without Exif: no tags, and an empty overlay.
         Dim plain As String = Path.Combine(dir, "plain.jpg")

@@ -54,6 +54,13 @@ Public Class ScreenAndLogTests
         Assert.False(CBool(Field(f, "_IsAppSleeping")))
         Assert.True(f.ChangeTimer.Enabled)
         Assert.Equal(1, DirectCast(Field(f, "_Files"), ArrayList).Count)
+
+        ' Waking sends its mouse and key input in the INPUT layout of this process.
+        Dim mouse As Type = GetType(PhotoFrame.SendInput).GetNestedType("INPUT", Reflection.BindingFlags.NonPublic)
+        Dim keys As Type = GetType(PhotoFrame.MainForm).GetNestedType("INPUT", Reflection.BindingFlags.NonPublic)
+        Assert.Equal(IntPtr.Size, Runtime.InteropServices.Marshal.OffsetOf(mouse, "mi").ToInt32())
+        Assert.Equal(If(IntPtr.Size = 8, 40, 28), Runtime.InteropServices.Marshal.SizeOf(mouse))
+        Assert.Equal(If(IntPtr.Size = 8, 40, 28), Runtime.InteropServices.Marshal.SizeOf(keys))
     End Sub
 
     <Fact>
