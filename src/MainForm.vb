@@ -50,8 +50,6 @@ Public Class MainForm
     Const KEYEVENTF_KEYUP As Integer = &H2
     Const KEYEVENTF_EXTENDEDKEY As Integer = &H1
     Const INPUT_KEYBOARD As Integer = 1
-    Const dwFlag1 As Integer = &H1
-    Const dwFlag3 As Integer = &H3
 
     'User32関数宣言
     <DllImport("user32.dll", CharSet:=CharSet.Auto)> _
@@ -89,14 +87,13 @@ Public Class MainForm
     <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> _
     Private Structure keyEvents
         Dim kCode As Integer   'キーコード
-        Dim kFrg As Short    '押し下げフラグ（0=ダウン 1=アップ）
+        Dim kFlag As Short   '押し下げフラグ（0=ダウン 1=アップ）
     End Structure
 
     '----------------------------------------------------------------------
     'キーボード入力シミュレート関数(キーイベント生成)
-    Private Sub SedKeyInput(ByVal wkey() As keyEvents)
+    Private Sub SendKeyInput(ByVal wkey() As keyEvents)
         Dim intWcnt As Integer
-        Dim rtn As Integer
         '構造体の設定
         Dim inputs() As INPUT
         ' GetUpperBound gives the last index, so inputs gets the same element count as wkey.
@@ -107,11 +104,11 @@ Public Class MainForm
             With inputs(I).ki
                 .wVk = wkey(I).kCode                         'キーコード
                 .wScan = MapVirtualKey(wkey(I).kCode, 0)     'キースキャンコード取得
-                ' Any nonzero kFrg is sent as a key-up.
-                If wkey(I).kFrg = 0 Then                     'キーダウン
-                    .dwFlags = dwFlag1
+                ' Any nonzero kFlag is sent as a key-up.
+                If wkey(I).kFlag = 0 Then                    'キーダウン
+                    .dwFlags = KEYEVENTF_EXTENDEDKEY
                 Else
-                    .dwFlags = dwFlag3                    'キーアップ
+                    .dwFlags = KEYEVENTF_EXTENDEDKEY Or KEYEVENTF_KEYUP    'キーアップ
                 End If
                 .time = 0
                 .dwExtraInfo = IntPtr.Zero
@@ -119,7 +116,7 @@ Public Class MainForm
         Next I
 
         'キーイベントの生成
-        rtn = SendInput(inputs.Length, inputs, Marshal.SizeOf(GetType(INPUT)))
+        SendInput(inputs.Length, inputs, Marshal.SizeOf(GetType(INPUT)))
     End Sub
 
     Private Sub ScreenSaverOn()
@@ -137,13 +134,13 @@ Public Class MainForm
         ReDim Preserve kEvents(1)
 
         kEvents(0).kCode = VK_SHIFT      'キーコード設定(Shift)
-        kEvents(0).kFrg = 0              '押し下げ中にする
+        kEvents(0).kFlag = 0             '押し下げ中にする
         kEvents(1).kCode = VK_SHIFT      'キーコード設定(Shift)
-        kEvents(1).kFrg = 1              '押し下げ終了にする
+        kEvents(1).kFlag = 1             '押し下げ終了にする
         'キーイベント要求発行
 
         Try
-            SedKeyInput(kEvents)
+            SendKeyInput(kEvents)
             CF.MouseMove()
             CF.Wait(5000)
         Catch ex As Exception
