@@ -216,8 +216,8 @@ Public Class CF
        System.Windows.Forms.Cursor.Position = pos
        pos = New Point(x + 5, y + 5)
        System.Windows.Forms.Cursor.Position = pos
-       ' A zero-distance move event with flag 1 is injected as user input.
-       SendInput.SendMouseInput(0, 0, 0, 1)
+       ' A zero-distance move event is injected as user input.
+       SendInput.SendMouseInput(0, 0, 0, SendInput.dwFlags.MOUSEEVENTF_MOVED)
    End Sub
 
 

@@ -881,7 +881,7 @@ Public Class MainForm
         _CurrentVobFile = ""
 
         Dim fs As New System.IO.FileStream(_CurrentMovieFile, IO.FileMode.Open, IO.FileAccess.Read)
-        Dim cd As New DiscUtils.Iso9660.CDReader(CType(fs, IO.Stream), True)
+        Dim cd As New DiscUtils.Iso9660.CDReader(fs, True)
         Dim vobFiles() As String = cd.GetFiles("", "*.vob*", IO.SearchOption.AllDirectories)
         Console.WriteLine("vobFiles:" & vobFiles.Count)
         If vobFiles.Length >= 1 Then
@@ -906,7 +906,7 @@ Public Class MainForm
         _CurrentVobFile = ""
         Try
             Using fs As New System.IO.FileStream(_CurrentMovieFile, IO.FileMode.Open, IO.FileAccess.Read)
-                Using cd As New DiscUtils.Iso9660.CDReader(CType(fs, IO.Stream), True)
+                Using cd As New DiscUtils.Iso9660.CDReader(fs, True)
                     Dim vobFiles() As String = cd.GetFiles("", "*.vob*", IO.SearchOption.AllDirectories)
                     Console.WriteLine("vobFiles:" & vobFiles.Count)
                     If vobFiles.Length >= 1 Then

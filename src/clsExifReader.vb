@@ -183,9 +183,9 @@ Friend Class clsExifReader
                 ' make the loop run forever.
                 VisitedIFDs.Add(Offset)
                 If boRL Then
-                    NumTags = CInt(Me.ExifTemp(Offset + 1) * 256 + Me.ExifTemp(Offset + 0))
+                    NumTags = Me.ExifTemp(Offset + 1) * 256 + Me.ExifTemp(Offset + 0)
                 Else
-                    NumTags = CInt(Me.ExifTemp(Offset + 0) * 256 + Me.ExifTemp(Offset + 1))
+                    NumTags = Me.ExifTemp(Offset + 0) * 256 + Me.ExifTemp(Offset + 1)
                 End If
 
                 Dim LDim As Integer
@@ -208,7 +208,7 @@ Friend Class clsExifReader
                         Me.aryIFDDir(LDim + KK).Tag_No = BitConverter.ToUInt16(Me.ExifTemp, Offset + 2 + (KK - 1) * 12)
                         Me.aryIFDDir(LDim + KK).Data_Format = BitConverter.ToUInt16(Me.ExifTemp, Offset + 2 + (KK - 1) * 12 + 2)
                         Me.aryIFDDir(LDim + KK).TagCount = BitConverter.ToInt32(Me.ExifTemp, Offset + 2 + (KK - 1) * 12 + 4)
-                        Select Case CInt(Me.aryIFDDir(LDim + KK).Data_Format)
+                        Select Case Me.aryIFDDir(LDim + KK).Data_Format
                             Case ExifFormatEnum.fmtBYTE, ExifFormatEnum.fmtSBYTE
                                 NumOfBytes = 1
                                 ' Values of 4 bytes or fewer sit in the entry's own value field.
@@ -363,10 +363,10 @@ Friend Class clsExifReader
                     Else
                         ' In the big-endian ("MM") branch, the layout is the same, but multi-byte
                         ' fields are assembled high byte first.
-                        Me.aryIFDDir(LDim + KK).Tag_No = CInt(ExifTemp(Offset + 2 + (KK - 1) * 12 + 0) * 256 + ExifTemp(Offset + 2 + (KK - 1) * 12 + 1))
-                        Me.aryIFDDir(LDim + KK).Data_Format = CInt(ExifTemp(Offset + 2 + (KK - 1) * 12 + 2) * 256 + ExifTemp(Offset + 2 + (KK - 1) * 12 + 3))
+                        Me.aryIFDDir(LDim + KK).Tag_No = ExifTemp(Offset + 2 + (KK - 1) * 12 + 0) * 256 + ExifTemp(Offset + 2 + (KK - 1) * 12 + 1)
+                        Me.aryIFDDir(LDim + KK).Data_Format = ExifTemp(Offset + 2 + (KK - 1) * 12 + 2) * 256 + ExifTemp(Offset + 2 + (KK - 1) * 12 + 3)
                         Me.aryIFDDir(LDim + KK).TagCount = Me.fnBA2Nbr(Offset + 2 + (KK - 1) * 12 + 4, 4, True)
-                        Select Case CInt(Me.aryIFDDir(LDim + KK).Data_Format)
+                        Select Case Me.aryIFDDir(LDim + KK).Data_Format
                             Case ExifFormatEnum.fmtBYTE, ExifFormatEnum.fmtSBYTE
                                 If Me.aryIFDDir(LDim + KK).TagCount <= 4 Then
                                     ' if the tag exists then the minimum is 1, but a zero really could have been stored
