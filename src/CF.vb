@@ -224,7 +224,6 @@ Public Class CF
    Private Shared Function GetPDFMatchesCount(ByVal regex As String, ByVal FileName As String) As Integer
        Try
 
-           Dim sb As New System.Text.StringBuilder("")
            Dim c As Integer = 0
            Dim r As New System.Text.RegularExpressions.Regex(regex)
            Using st As New IO.FileStream(FileName, IO.FileMode.Open, IO.FileAccess.Read)

@@ -169,12 +169,9 @@ Friend Class clsExifReader
     ''' per tag.
     ''' </summary>
     Private Sub GetTags(ByRef Offset As Integer)
-        Dim DataIn2Nxt As Byte() = {}
         Dim NumTags As Integer
         Dim NumOfBytes As Integer
         Dim KK As Integer, TT As Integer
-        Dim LOffset2NextIFD As Integer
-        Dim LOffset2ExifSubIFD As Integer
         Dim boAlreadyDone As Boolean
         Dim VisitedIFDs As New System.Collections.Generic.HashSet(Of Integer)
         Try
@@ -553,7 +550,7 @@ Friend Class clsExifReader
     Private Function fnBA2Nbr(ByVal Offset As Integer, ByVal NumBytes As Integer, ByVal boLR As Boolean) As Integer
         ' Reads a big-endian 2- or 4-byte integer at Offset
 
-        Dim LclAry(3) As Byte, LclNbr As Int32, LclNbr2 As Int32
+        Dim LclAry(3) As Byte
         Dim KK As Integer
         Dim LclShift As Integer
         Try
@@ -579,11 +576,9 @@ Friend Class clsExifReader
                 Next
             End If
             If NumBytes = 4 Then
-                LclNbr = BitConverter.ToInt32(LclAry, 0)
-                fnBA2Nbr = LclNbr
+                fnBA2Nbr = BitConverter.ToInt32(LclAry, 0)
             ElseIf NumBytes = 2 Then
-                LclNbr2 = BitConverter.ToUInt16(LclAry, 2)
-                fnBA2Nbr = LclNbr2
+                fnBA2Nbr = BitConverter.ToUInt16(LclAry, 2)
             Else
                 MessageBox.Show("Internal error: can parse only 2 or 4 bytes, not " & NumBytes, "fnBA2Nbr", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 fnBA2Nbr = 0
